@@ -1,0 +1,55 @@
+' The update runs as its user starts it: `mono MAJTurboUpDate.exe <Version>` in a copy of the program's
+' folder, under MONO_IOMAP=all, its messages answered with Return.
+Public Class MiseAJourTests
+    Implements IDisposable
+
+    Private ReadOnly dossier As String = Path.Combine(Path.GetTempPath(), "MAJTurboUpDate" & Guid.NewGuid().ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(dossier)
+        For Each fichier In Directory.GetFiles(Path.GetDirectoryName(GetType(FrmPrincipale).Assembly.Location))
+            File.Copy(fichier, Path.Combine(dossier, Path.GetFileName(fichier)))
+        Next
+        File.WriteAllText(Path.Combine(dossier, "TurboMAJv2.exe"), "ancienne")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(dossier, True)
+    End Sub
+
+    <Fact>
+    Public Sub UpdateReplacesTurboMAJv2AndRecordsItInBpeuroIni()
+        Directory.CreateDirectory(Path.Combine(dossier, "TurboUpdate", "1.2"))
+        File.WriteAllText(Path.Combine(dossier, "TurboUpdate", "1.2", "TurboMAJv2.exe"), "nouvelle")
+
+        Lancer("1.2")
+
+        Assert.Equal("nouvelle", File.ReadAllText(Path.Combine(dossier, "TurboMAJv2.exe")))
+        Assert.Equal("ancienne", File.ReadAllText(Path.Combine(dossier, "TurboUpdate", "1.2", "TurboMAJv2.exe.old")))
+        Dim bpeuro = Path.Combine(dossier, "bpeuro.ini")
+        Assert.Equal("1.2", LireFichierINI(bpeuro, "GENERAL", "NumVersion"))
+        Assert.Equal("0", LireFichierINI(bpeuro, "GENERAL", "InstallationMAJ"))
+        Assert.Equal("0", LireFichierINI(bpeuro, "GENERAL", "NBEssaisMAJ"))
+    End Sub
+
+    <Fact>
+    Public Sub MissingUpdateFileCancelsTheUpdate()
+        Lancer("1.2")
+
+        Assert.Equal("ancienne", File.ReadAllText(Path.Combine(dossier, "TurboMAJv2.exe")))
+        Assert.False(File.Exists(Path.Combine(dossier, "bpeuro.ini")))
+    End Sub
+
+    Private Sub Lancer(version As String)
+        Dim demarrage As New ProcessStartInfo("mono", "MAJTurboUpDate.exe " & version) With {.WorkingDirectory = dossier, .UseShellExecute = False}
+        demarrage.EnvironmentVariables("MONO_IOMAP") = "all"
+        Using programme = Process.Start(demarrage)
+            Dim limite = Date.Now.AddSeconds(60)
+            While Not programme.WaitForExit(500) AndAlso Date.Now < limite
+                Process.Start("xdotool", "key Return").WaitForExit()
+            End While
+            If Not programme.HasExited Then programme.Kill()
+            Assert.True(programme.HasExited AndAlso Date.Now < limite, "MAJTurboUpDate did not end")
+        End Using
+    End Sub
+End Class
