@@ -100,6 +100,7 @@ Module Divers
 
         IniFile = Application.StartupPath & "\bpeuro.ini"
 
+        Logo.gestionLogo()
         FormMaj = New FrmPrincipale()
         FormMaj.ShowDialog()
 

@@ -22,8 +22,9 @@ Public Class MiseAJourTests
         Directory.CreateDirectory(Path.Combine(dossier, "TurboUpdate", "1.2"))
         File.WriteAllText(Path.Combine(dossier, "TurboUpdate", "1.2", "TurboMAJv2.exe"), "nouvelle")
 
-        Lancer("1.2")
+        Dim icone = Lancer("1.2")
 
+        Assert.Matches("= 16, 16(, 0)+$", icone.Trim())
         Assert.Equal("nouvelle", File.ReadAllText(Path.Combine(dossier, "TurboMAJv2.exe")))
         Assert.Equal("ancienne", File.ReadAllText(Path.Combine(dossier, "TurboUpdate", "1.2", "TurboMAJv2.exe.old")))
         Dim bpeuro = Path.Combine(dossier, "bpeuro.ini")
@@ -40,16 +41,28 @@ Public Class MiseAJourTests
         Assert.False(File.Exists(Path.Combine(dossier, "bpeuro.ini")))
     End Sub
 
-    Private Sub Lancer(version As String)
+    ' Gives the window's icon (_NET_WM_ICON), read while it is open, once the program has ended.
+    Private Function Lancer(version As String) As String
         Dim demarrage As New ProcessStartInfo("mono", "MAJTurboUpDate.exe " & version) With {.WorkingDirectory = dossier, .UseShellExecute = False}
         demarrage.EnvironmentVariables("MONO_IOMAP") = "all"
         Using programme = Process.Start(demarrage)
-            Dim limite = Date.Now.AddSeconds(60)
+            Dim fenetre = "", limite = Date.Now.AddSeconds(60)
+            While fenetre = "" AndAlso Not programme.WaitForExit(100) AndAlso Date.Now < limite
+                fenetre = Commande("xdotool", "search --name ""Jour de TurboUpdate""").Split(ChrW(10))(0)
+            End While
+            Dim icone = Commande("xprop", "-id " & fenetre & " -f _NET_WM_ICON 32c "" = $0+"" _NET_WM_ICON")
             While Not programme.WaitForExit(500) AndAlso Date.Now < limite
-                Process.Start("xdotool", "key Return").WaitForExit()
+                Commande("xdotool", "key Return")
             End While
             If Not programme.HasExited Then programme.Kill()
             Assert.True(programme.HasExited AndAlso Date.Now < limite, "MAJTurboUpDate did not end")
+            Return icone
         End Using
-    End Sub
+    End Function
+
+    Private Shared Function Commande(nom As String, arguments As String) As String
+        Using outil = Process.Start(New ProcessStartInfo(nom, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Return outil.StandardOutput.ReadToEnd()
+        End Using
+    End Function
 End Class
