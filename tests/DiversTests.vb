@@ -14,15 +14,10 @@ Public Class DiversTests
     End Sub
 
     <Fact>
-    Public Sub EcrireFichierINIThenLireFichierINIGivesTheValueBack()
-        EcrireFichierINI(ini, "GENERAL", "NumVersion", "1.2")
-        Assert.Equal("1.2", LireFichierINI(ini, "general", "numversion"))
-    End Sub
-
-    <Fact>
     Public Sub LireFichierINIGivesTheDefaultWhenFileSectionOrKeyIsMissing()
         Assert.Equal("defaut", LireFichierINI(ini, "GENERAL", "NumVersion", "defaut"))
         EcrireFichierINI(ini, "GENERAL", "NumVersion", "1.2")
+        Assert.Equal("1.2", LireFichierINI(ini, "general", "numversion"))
         Assert.Equal("defaut", LireFichierINI(ini, "GENERAL", "NBEssaisMAJ", "defaut"))
         Assert.Equal("defaut", LireFichierINI(ini, "LOGO", "NumVersion", "defaut"))
     End Sub
