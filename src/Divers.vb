@@ -27,10 +27,11 @@ Public Class ClsGestionProcessus
 
     ''' <summary>
     ''' The mutex is released only when the last IsRunning call acquired it, because ReleaseMutex on
-    ''' an unowned mutex throws.
+    ''' an unowned mutex throws. The handle is closed in every case.
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         If _siMutexOwned Then _siMutex.ReleaseMutex()
+        _siMutex.Close()
     End Sub
 
 End Class

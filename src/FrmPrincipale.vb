@@ -9,8 +9,8 @@ Public Class FrmPrincipale
 
         ' The icon is set after InitializeComponent so that it replaces the icon the designer
         ' loads from resources; IconeSuiteEntreprise is only filled in when Logo.gestionLogo has
-        ' been run.
-        Me.Icon = Logo.IconeSuiteEntreprise
+        ' loaded it, and otherwise the designer's icon stays.
+        If Logo.IconeSuiteEntreprise IsNot Nothing Then Me.Icon = Logo.IconeSuiteEntreprise
 
     End Sub
 
@@ -107,7 +107,12 @@ Public Class FrmPrincipale
             End
 
         Catch oException As Exception
-
+            ' Once blnArretTimer1 is set no later tick retries, so a failed file step is shown and
+            ' ends the program, as the checks above do.
+            If blnArretTimer1 Then
+                MsgBox("La mise à jour a échoué : " & oException.Message)
+                End
+            End If
         Finally
             Instance.Dispose()
         End Try

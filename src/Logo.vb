@@ -72,7 +72,7 @@ Module Logo
         Dim strCheminIni As String = System.Windows.Forms.Application.StartupPath & "\logo.ini"
 
         ' Chargement du logo
-        gintLogoPackage = CInt(LireFichierINI(strCheminIni, "LOGO", "Logo", ""))
+        gintLogoPackage = CInt(LireFichierINI(strCheminIni, "LOGO", "Logo", "0"))
 
         ' Chargement de l'adresse web
         gstrAdresseWeb = LireFichierINI(strCheminIni, "LOGO", "AdresseWeb", "")

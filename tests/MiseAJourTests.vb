@@ -24,13 +24,31 @@ Public Class MiseAJourTests
 
         Dim icone = Lancer("1.2")
 
-        Assert.Matches("= 16, 16(, 0)+$", icone.Trim())
+        ' The grey of the branding's Icone0032, not the form's own blank icon.
+        Assert.Matches("= 16, 16(, 4286611584)+$", icone.Trim())
         Assert.Equal("nouvelle", File.ReadAllText(Path.Combine(dossier, "TurboMAJv2.exe")))
         Assert.Equal("ancienne", File.ReadAllText(Path.Combine(dossier, "TurboUpdate", "1.2", "TurboMAJv2.exe.old")))
         Dim bpeuro = Path.Combine(dossier, "bpeuro.ini")
         Assert.Equal("1.2", LireFichierINI(bpeuro, "GENERAL", "NumVersion"))
         Assert.Equal("0", LireFichierINI(bpeuro, "GENERAL", "InstallationMAJ"))
         Assert.Equal("0", LireFichierINI(bpeuro, "GENERAL", "NBEssaisMAJ"))
+    End Sub
+
+    <Fact>
+    Public Sub LockedUpdateFileIsReportedAndNotRecorded()
+        Dim nouvelle = Path.Combine(dossier, "TurboUpdate", "1.2", "TurboMAJv2.exe")
+        Directory.CreateDirectory(Path.GetDirectoryName(nouvelle))
+        File.WriteAllText(nouvelle, "nouvelle")
+        ' Immutable, the new file can't be moved, even by root; the failure's message is answered.
+        Commande("chattr", "+i " & nouvelle)
+        Try
+            Lancer("1.2")
+        Finally
+            Commande("chattr", "-i " & nouvelle)
+        End Try
+
+        Assert.Equal("ancienne", File.ReadAllText(nouvelle & ".old"))
+        Assert.False(File.Exists(Path.Combine(dossier, "bpeuro.ini")))
     End Sub
 
     <Fact>
