@@ -64,11 +64,12 @@ Public Class MiseAJourTests
         Dim demarrage As New ProcessStartInfo("mono", "MAJTurboUpDate.exe " & version) With {.WorkingDirectory = dossier, .UseShellExecute = False}
         demarrage.EnvironmentVariables("MONO_IOMAP") = "all"
         Using programme = Process.Start(demarrage)
-            Dim fenetre = "", limite = Date.Now.AddSeconds(60)
-            While fenetre = "" AndAlso Not programme.WaitForExit(100) AndAlso Date.Now < limite
+            Dim fenetre = "", icone = "", limite = Date.Now.AddSeconds(60)
+            ' The window may be named a moment before it is given its icon: the icon is read until it is there.
+            While Not icone.Contains("=") AndAlso Not programme.WaitForExit(100) AndAlso Date.Now < limite
                 fenetre = Commande("xdotool", "search --name ""Jour de TurboUpdate""").Split(ChrW(10))(0)
+                If fenetre <> "" Then icone = Commande("xprop", "-id " & fenetre & " -f _NET_WM_ICON 32c "" = $0+"" _NET_WM_ICON")
             End While
-            Dim icone = Commande("xprop", "-id " & fenetre & " -f _NET_WM_ICON 32c "" = $0+"" _NET_WM_ICON")
             While Not programme.WaitForExit(500) AndAlso Date.Now < limite
                 Commande("xdotool", "key Return")
             End While
