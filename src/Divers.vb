@@ -90,12 +90,10 @@ Module Divers
     ''' NumVersion; other arguments are ignored. ShowDialog blocks until the form closes.
     ''' </summary>
     Public Sub main(ByVal CmdArgs() As String)
-        Dim Nb As Integer
         Dim FormMaj As FrmPrincipale
 
         ' Récupération de la version de la mise à jour
-        Nb = CmdArgs.Length
-        If Nb <> 0 Then
+        If CmdArgs.Length <> 0 Then
             Version = CmdArgs(0)
         End If
 
