@@ -110,15 +110,13 @@ Module Divers
     ''' gets the default in that case. The Catch only covers a failure of the call itself.
     ''' </summary>
     Public Function LireFichierINI(ByVal strCheminFichier As String, ByVal Entete As String, ByVal Variable As String, Optional ByVal StrDefault As String = "") As String
-        Dim strVariable As String = StrDefault
         Dim output As StringBuilder = New StringBuilder(MAX_ENTRY)
-        Dim result As Int32
 
         Try
-            result = GetPrivateProfileString(Entete, Variable, strVariable, output, MAX_ENTRY, strCheminFichier)
+            GetPrivateProfileString(Entete, Variable, StrDefault, output, MAX_ENTRY, strCheminFichier)
             LireFichierINI = output.ToString()
         Catch ex As Exception
-            LireFichierINI = strVariable
+            LireFichierINI = StrDefault
         End Try
 
     End Function
