@@ -101,8 +101,8 @@ Public Class FrmPrincipale
             ' below are always reset to 0.
             If Divers.Version <> "0" Then Divers.EcrireFichierINI(Divers.IniFile, "GENERAL", "NumVersion", Divers.Version)
 
-            Divers.EcrireFichierINI(Divers.IniFile, "GENERAL", "InstallationMAJ", CStr(0))
-            Divers.EcrireFichierINI(Divers.IniFile, "GENERAL", "NBEssaisMAJ", CStr(0))
+            Divers.EcrireFichierINI(Divers.IniFile, "GENERAL", "InstallationMAJ", "0")
+            Divers.EcrireFichierINI(Divers.IniFile, "GENERAL", "NBEssaisMAJ", "0")
 
             End
 
